@@ -55,6 +55,7 @@ Partial Public Class frmMapas
     Public VarProducto As New VariablesProducto()
     Public VarTerritorio As New VariablesTerritorio()
     Public VarMapas As New VariablesMapas()
+    Private proxy As ClassProxy
 
     Public Sub New()
         InitializeComponent()
@@ -235,6 +236,7 @@ Partial Public Class frmMapas
                 .DataBase = GetSetting("MIBERO", "USUARIO", "DataBase", "")
                 .IdUnico = GetSetting("MIBERO", "USUARIO", "IdUnico", "")
                 .Red = GetSetting("MIBERO", "USUARIO", "Red", "")
+                .MarcaRed = GetSetting("Mibero", "USUARIO", "MarcaUsuario", "")
 
                 Dim valor As String
                 valor = GetSetting("MIBERO", "USUARIO", "PuntosVenta", "0")
@@ -289,6 +291,27 @@ Partial Public Class frmMapas
         End Try
     End Sub
 
+    Private Sub frmMapas_New_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            LeerDatosRegistro()
+
+            PathTemp = Path.Combine(Path.GetTempPath(), MyProductOnline)
+            Directory.CreateDirectory(PathTemp)
+
+            cultureDecimalSeparator = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+            cultureMillesSeparator = CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator
+
+            ComprobarVersion()
+            cargarTablaMapasUsuario(UserInfo.IdUnico)
+            cargarVariablesMapa()
+            cargarRedesCompetencia()
+
+            MP.NewMap(MapPoint.GeoMapRegion.geoMapEurope)
+        Catch ex As Exception
+            MsgBox("Error al cargar los mapas." & vbCrLf & ex.Message, MsgBoxStyle.Information, MyProductOnline)
+        End Try
+    End Sub
+
 #Region "PushPins Competencia"
     Private Sub cargarRedesCompetencia()
         Dim sql As String = "SELECT DISTINCT M.MARCA " & _
@@ -324,12 +347,41 @@ Partial Public Class frmMapas
         End If
 
     End Sub
+
+    Private Sub btnPushPin_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs)
+        PintarPushPinsRed(UserInfo.MarcaRed)
+    End Sub
+
+    Private Sub cmbRed2_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If cargando = True Or cmbRed2.SelectedIndex = -1 Then Exit Sub
+        PintarPushPinsRed(cmbRed2.Text)
+        cmbRed2.Visible = False
+    End Sub
+
+    Private Sub PintarPushPinsRed(ByVal marca As String)
+        Dim MiCapa As MapPoint.DataSet
+        Dim FileName As String = (PathTemp & "\" & "PUSHPINS_MAPA.txt").Replace("\\", "\")
+        Dim iconoLocal As String = (PathTemp & "\" & "ICONO_" & Chr(contIconoMarcas) & ".bmp").Replace("\\", "\")
+        Dim sql As String = "SELECT R.NOMBRE,R.LATITUD,R.LONGITUD " & _
+                    "FROM GEO_REDES.DBO.REDES R " & _
+                    "WHERE R.PRODUCT='" & Replace(UserInfo.Product, "'", "''") & "' " & _
+                    "AND R.MARCA='" & Replace(marca, "'", "''") & "'"
+
+        If Not CrearFicheroFromSQL(sql, FileName, UserInfo.idiomaMappointENG) Then Exit Sub
+        MiCapa = MP.ActiveMap.DataSets.ImportData(FileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
+        MiCapa.Name = marca
+
+        contIconoMarcas += 1
+        If DescargaIcono(marca & ".bmp", iconoLocal) AndAlso File.Exists(iconoLocal) Then
+            MiCapa.Symbol = MP.ActiveMap.Symbols.Add(iconoLocal).ID
+        End If
+    End Sub
 #End Region
 
 #Region "Funciones nueva interface"
     Private Sub btnDato_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDato.Click
         If btnDato.Text.ToString.IndexOf(" --> ") <> -1 Then
-            lbSenderOwner.Text = btnDato.Text.ToString.Substring(0, btnDato.Text.ToString.IndexOf(" --> ") - 1)
+            lbSenderOwner.Text = btnDato.Text.ToString.Substring(0, btnDato.Text.ToString.IndexOf(" --> "))
             lbSender.Text = btnDato.Text.ToString.Substring(btnDato.Text.ToString.IndexOf(" --> ") + Len(" --> "))
         End If
 
@@ -391,7 +443,7 @@ Partial Public Class frmMapas
                 .ShowImageMargin = False
             End With
 
-            For Each menu In aGrupos
+            For Each menu As String In aGrupos
 
                 ' creamos el menuitem del grupo
 
@@ -606,7 +658,7 @@ otraParte:
     Private Sub bntLider_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bntLider.Click
 
         If bntLider.Text.ToString.IndexOf(" --> ") <> -1 Then
-            lbSenderOwner.Text = bntLider.Text.ToString.Substring(0, bntLider.Text.ToString.IndexOf(" --> ") - 1)
+            lbSenderOwner.Text = bntLider.Text.ToString.Substring(0, bntLider.Text.ToString.IndexOf(" --> "))
             lbSender.Text = bntLider.Text.ToString.Substring(bntLider.Text.ToString.IndexOf(" --> ") + Len(" --> "))
         End If
 
@@ -677,9 +729,174 @@ otraParte:
         frmProgressDialog.Close()
 
     End Sub
+
+    Private Sub generarMapa(ByVal tipo As tipoMapa, ByVal nivel As tipoNivelMapa, ByVal datoOwner As String, ByVal dato As String)
+        Dim MyFileName As String
+        Dim MiCapa As MapPoint.DataSet
+        Dim tipoDato As tipoDatoMapa
+        Dim campoDato As String = ""
+        Dim sql As String
+
+        frmProgressDialog.MostrarProgressBar(MyProductOnline, "Generando mapa...", 2, Me, 0, False)
+        Select Case datoOwner
+            Case "Todos"
+                tipoDato = tipoDatoMapa.mercado
+            Case "Mercados"
+                tipoDato = tipoDatoMapa.mercado
+                campoDato = "MERCADO"
+            Case "Segmentos"
+                tipoDato = tipoDatoMapa.segmento
+                campoDato = "SEG"
+            Case "Subsegmentos"
+                tipoDato = tipoDatoMapa.subsegmento
+                campoDato = "SUBSEG"
+            Case "Marcas"
+                tipoDato = tipoDatoMapa.marca
+                campoDato = "MARCA"
+            Case Else
+                tipoDato = tipoDatoMapa.grupoMarca
+                campoDato = "MARCA"
+        End Select
+
+        ' Matriculaciones del dato por unidad del nivel; para cuotas, también el total de la unidad (DATO / DATO_2).
+        Dim matDato As String = "SUM(D.MATRICUL)"
+        If campoDato <> "" Then matDato = "SUM(CASE WHEN D." & campoDato & "='" & Replace(dato, "'", "''") & "' THEN D.MATRICUL ELSE 0 END)"
+        If tipo = tipoMapa.cuotas Or tipo = tipoMapa.tartaCuotas Then
+            matDato = matDato & "*100 AS DATO,SUM(D.MATRICUL) AS DATO_2"
+        Else
+            matDato = matDato & " AS DATO"
+        End If
+
+        Select Case nivel
+            Case tipoNivelMapa.region, tipoNivelMapa.zona, tipoNivelMapa.concesion
+                sql = "SELECT " & UnidadNivelMapa(nivel) & " AS NOMBRE,AVG(T.LATITUD) AS LATITUD,AVG(T.LONGITUD) AS LONGITUD," & matDato & " " & _
+                      "FROM (" & sqlMapas & ") D,administracionOnline.dbo.ProvinciasDefaultOnline P,administracionOnLine.dbo.territorio T," & _
+                      UserInfo.databaseRED & "Red_Redes R," & UserInfo.databaseRED & "Zona_Redes Z," & UserInfo.databaseRED & "Concesion_Redes C " & _
+                      "WHERE D.NPROV=P.provincia AND T.IDPROV=P.IdProv AND T.NMUNI=D.NMUNI AND T.CPOST=D.CPOST " & _
+                      "AND R.ID_RED=" & UserInfo.idRed & " AND R.IDPROV=P.IdProv AND R.NMUNI=D.NMUNI AND R.CPOST=D.CPOST " & _
+                      "AND Z.ID_RED=R.ID_RED AND Z.IDZONA=R.IDZONA AND C.ID_RED=R.ID_RED AND C.IDZONA=R.IDZONA AND C.IDCONCESION=R.IDCONCESION "
+            Case Else
+                sql = "SELECT " & UnidadNivelMapa(nivel) & " AS " & [Enum].GetName(GetType(tipoNivelMapa), nivel).ToUpper & "," & matDato & " " & _
+                      "FROM (" & sqlMapas & ") D,administracionOnline.dbo.ProvinciasDefaultOnline P " & _
+                      "WHERE D.NPROV=P.provincia "
+        End Select
+        sql &= "GROUP BY " & UnidadNivelMapa(nivel) & " ORDER BY 1"
+
+        frmProgressDialog.PerformStep("Generando datos...")
+        MyFileName = PathTemp & "\" & "DATOS_MAPA.txt"
+        MyFileName = MyFileName.Replace("\\", "\")
+        BorrarCapasMapa(0, False)
+        If Not CrearFicheroFromSQL(sql, MyFileName, UserInfo.idiomaMappointENG) Then Exit Sub
+        MiCapa = MP.ActiveMap.DataSets.ImportData(MyFileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
+        TipoDisposicionDatosMapa(nivel, tipoDato, MiCapa, dato)
+    End Sub
+
+    Private Function UnidadNivelMapa(ByVal nivel As tipoNivelMapa) As String
+        Select Case nivel
+            Case tipoNivelMapa.region
+                Return "R.REGION"
+            Case tipoNivelMapa.zona
+                Return "Z.NOMBRE"
+            Case tipoNivelMapa.concesion
+                Return "C.NOMBRE"
+            Case tipoNivelMapa.comunidadAutonoma
+                Return "P.COMUNIDAD"
+            Case tipoNivelMapa.cp
+                Return "D.CPOST"
+            Case Else
+                Return "D.NPROV"
+        End Select
+    End Function
+
+    Private Sub generarMapaLider(ByVal tipo As tipoMapa, ByVal nivel As tipoNivelMapa, ByVal datoOwner As String, ByVal dato As String)
+        Dim MyFileName As String
+        Dim MiCapa As MapPoint.DataSet
+        Dim marcasLider As String = ""
+        Dim sql As String
+
+        frmProgressDialog.MostrarProgressBar(MyProductOnline, "Generando mapa...", 2, Me, 0, False)
+        ' El líder se busca entre las marcas del usuario o, si se eligió su grupo, entre las del grupo.
+        If datoOwner <> "Marcas" Then
+            marcasLider = "WHERE D.MARCA IN (SELECT NombreSubGrupo FROM administracionOnline.dbo.usrGruposmarcasOnline " & _
+                          "WHERE IdUser='" & Replace(UserInfo.IdUser, "'", "''") & "' " & _
+                          "and PassUser='" & Replace(UserInfo.PassUser, "'", "''") & "' " & _
+                          "and Product='" & Replace(UserInfo.Product, "'", "''") & "' " & _
+                          "and BbDd='" & Replace(UserInfo.DataBase, "'", "''") & "' " & _
+                          "And NOMBREGRUPO = '" & Replace(datoOwner, "'", "''") & "') "
+        End If
+
+        sql = "SELECT D.NPROV,D.MARCA,SUM(D.MATRICUL) AS MAT " & _
+              "INTO #MARCAS " & _
+              "FROM (" & sqlMapas & ") D " & marcasLider & _
+              "GROUP BY D.NPROV,D.MARCA "
+        sql += "SELECT M.NPROV AS PROVINCIA,M.MARCA AS LIDER," & _
+               "(SELECT SUM(CASE WHEN X.MARCA='" & Replace(dato, "'", "''") & "' THEN X.MAT ELSE 0 END) FROM #MARCAS X WHERE X.NPROV=M.NPROV)*100 AS DATO," & _
+               "M.MAT AS DATO_2 " & _
+               "FROM #MARCAS M " & _
+               "WHERE M.MAT=(SELECT MAX(Y.MAT) FROM #MARCAS Y WHERE Y.NPROV=M.NPROV) ORDER BY 1"
+
+        frmProgressDialog.PerformStep("Generando datos...")
+        MyFileName = PathTemp & "\" & "DATOS_MAPA.txt"
+        MyFileName = MyFileName.Replace("\\", "\")
+        BorrarCapasMapa(0, False)
+        If Not CrearFicheroFromSQL(sql, MyFileName, UserInfo.idiomaMappointENG) Then Exit Sub
+        MiCapa = MP.ActiveMap.DataSets.ImportData(MyFileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
+        TipoDisposicionDatosMapa(nivel, tipoDatoMapa.marca, MiCapa, dato)
+    End Sub
+
+    ' Quita las capas de datos del mapa a partir de la posición "desde" y deja el mapa como guardado o no.
+    Private Sub BorrarCapasMapa(ByVal desde As Integer, ByVal guardado As Boolean)
+        While MP.ActiveMap.DataSets.Count > desde
+            MP.ActiveMap.DataSets(desde).Delete()
+        End While
+        MP.ActiveMap.Saved = guardado
+    End Sub
+
+    Private Function MostrarDatosPor(ByVal nivel As tipoNivelMapa) As MapPoint.GeoShowDataBy
+        Select Case nivel
+            Case tipoNivelMapa.comunidadAutonoma
+                Return MapPoint.GeoShowDataBy.geoShowByRegion1
+            Case tipoNivelMapa.provincia
+                Return MapPoint.GeoShowDataBy.geoShowByRegion2
+            Case tipoNivelMapa.cp
+                Return MapPoint.GeoShowDataBy.geoShowByZipCode
+            Case Else
+                Return MapPoint.GeoShowDataBy.geoShowByLatLong
+        End Select
+    End Function
+
+    ' Cómo se muestra una capa: áreas sombreadas para los niveles con territorio y círculos para los puntos;
+    ' las cuotas (y el mapa de municipios) dividen DATO por DATO_2, y los tipos tarta se muestran como tartas.
+    Private Sub TipoDisposicionDatosMapa(ByVal nivel As tipoNivelMapa, ByVal tipoDato As tipoDatoMapa, ByVal MiCapa As MapPoint.DataSet, ByVal titulo As String)
+        Dim tipoMapaMP As MapPoint.GeoDataMapType = MapPoint.GeoDataMapType.geoDataMapTypeShadedArea
+        Dim dividirPor As MapPoint.Field = Nothing
+        Dim cuotas As Boolean = (nivel = tipoNivelMapa.municipio Or userTipoMapa() = tipoMapa.cuotas Or userTipoMapa() = tipoMapa.tartaCuotas)
+
+        If MostrarDatosPor(nivel) = MapPoint.GeoShowDataBy.geoShowByLatLong Then
+            tipoMapaMP = If(cuotas, MapPoint.GeoDataMapType.geoDataMapTypeShadedCircle, MapPoint.GeoDataMapType.geoDataMapTypeSizedCircle)
+        End If
+        If cuotas Then dividirPor = MiCapa.Fields("DATO_2")
+        If nivel <> tipoNivelMapa.municipio And (userTipoMapa() = tipoMapa.tartaMatriculaciones Or userTipoMapa() = tipoMapa.tartaCuotas) Then
+            tipoMapaMP = MapPoint.GeoDataMapType.geoDataMapTypePie
+        End If
+
+        MiCapa.DisplayDataMap(tipoMapaMP, MiCapa.Fields("DATO"), MostrarDatosPor(nivel), 5, dividirPor).LegendTitle = titulo
+        MiCapa.Name = titulo
+    End Sub
 #End Region
 
 #Region " Format Bar Items"
+
+    Private Sub btnAbrir_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs)
+        Dim Opener As New OpenFileDialog()
+        Opener.DefaultExt = "ptm"
+        Opener.Filter = "Ficheros de mapas (*.ptm)|*.ptm"
+        Opener.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
+        If Opener.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            MP.OpenMap(Opener.FileName)
+        End If
+        Opener.Dispose()
+    End Sub
 
     Private Sub btnGrabar_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles btnGrabar.ItemClick
         Dim Saver As New SaveFileDialog()
@@ -1243,6 +1460,31 @@ otraParte:
             End With
         End If
         System.Windows.Forms.Cursor.Current = Cursors.Default
+    End Sub
+
+    ' El territorio de la concesión: sus códigos postales en la red del usuario.
+    Private Sub PintarConcesion(ByVal IdZona As Integer, ByVal IdConcesion As Integer, ByVal nivel As tipoNivelMapa)
+        PintarTerritorio("AND R.IDCONCESION=" & IdConcesion & " ", IdZona, btnElegirConcesion.Text, nivel)
+    End Sub
+
+    ' Los códigos postales de la zona, cada uno con la concesión a la que pertenece, para que la concesión destaque entre sus vecinas.
+    Private Sub PintarTerritorioConcesion(ByVal IdZona As Integer, ByVal IdConcesion As Integer)
+        PintarTerritorio("", IdZona, "Zona de " & btnElegirConcesion.Text, tipoNivelMapa.cp)
+    End Sub
+
+    Private Sub PintarTerritorio(ByVal filtro As String, ByVal IdZona As Integer, ByVal nombreCapa As String, ByVal nivel As tipoNivelMapa)
+        Dim MiCapa As MapPoint.DataSet
+        Dim FileName As String = (PathTemp & "\" & "TERRITORIO_MAPA.txt").Replace("\\", "\")
+        Dim sql As String = "SELECT DISTINCT replicate('0',5-LEN(cast(R.CPOST as varchar)))+CAST(R.CPOST as varchar) AS CP,C.NOMBRE AS TERRITORIO " & _
+                            "FROM " & UserInfo.databaseRED & "Red_Redes R," & UserInfo.databaseRED & "Concesion_Redes C " & _
+                            "WHERE R.ID_RED=" & UserInfo.idRed & " AND R.IDZONA=" & IdZona & " " & filtro & _
+                            "AND C.ID_RED=R.ID_RED AND C.IDZONA=R.IDZONA AND C.IDCONCESION=R.IDCONCESION ORDER BY 1"
+
+        frmProgressDialog.PerformStep("Generando territorio...")
+        If Not CrearFicheroFromSQL(sql, FileName, UserInfo.idiomaMappointENG) Then Exit Sub
+        MiCapa = MP.ActiveMap.DataSets.ImportData(FileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
+        MiCapa.DisplayDataMap(MapPoint.GeoDataMapType.geoDataMapTypeShadedArea, MiCapa.Fields(2), MostrarDatosPor(nivel)).LegendTitle = nombreCapa
+        MiCapa.Name = nombreCapa
     End Sub
 
     Private Sub PintarMatriculacionesConcesion(ByVal IdZona As String, ByVal IdConcesion As String)
