@@ -69,6 +69,31 @@ Friend Class Ventana
         Return If(campo Is Nothing, dialogo.Text, CStr(campo.GetValue(dialogo)))
     End Function
 
+    ' Answers a file dialog with a path and its Save or Open button.
+    Public Shared Function ElegirFichero(ByVal ruta As String) As Action(Of Form)
+        Return Sub(dialogo)
+                   dialogo.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = ruta
+                   dialogo.Controls.OfType(Of Button).First(Function(b) b.Text = "Save" Or b.Text = "Open").PerformClick()
+               End Sub
+    End Function
+
+    ' Chooses an entry of a menu by the texts on the way to it.
+    Public Shared Sub ElegirMenu(ByVal items As ToolStripItemCollection, ParamArray ruta() As String)
+        Dim item As ToolStripMenuItem = items.OfType(Of ToolStripMenuItem).First(Function(i) i.Text = ruta(0))
+        If ruta.Length = 1 Then item.PerformClick() Else ElegirMenu(item.DropDownItems, ruta.Skip(1).ToArray())
+    End Sub
+
+    ' Picks the dato in btnDato's menu (or bntLider's) as the user does.
+    Public Sub ElegirDato(ByVal boton As CheckBox, ParamArray ruta() As String)
+        Pulsar(boton)
+        ElegirMenu(Form.ContextMenu1.Items, ruta)
+    End Sub
+
+    ' The items that the toolbar's popup menus put on the bar manager, by their Name.
+    Public Function ItemsMenu(ByVal nombre As String) As List(Of DevExpress.XtraBars.BarItem)
+        Return Form.BarManager1.Items.Where(Function(i) i.Name = nombre).ToList()
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not Form.IsDisposed Then Form.Close()
     End Sub
