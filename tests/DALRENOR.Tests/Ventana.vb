@@ -7,12 +7,14 @@ Imports System.Reflection
 
 Friend Class Ventana
     Implements IDisposable
-    Private Shared servidor As String
     Public ReadOnly Form As frmMapas
+
+    Shared Sub New()
+        Server.Program.Iniciar("8731")
+    End Sub
 
     ' ajustes: further session lines (application|section|key|value) written after the sample user's.
     Public Sub New(ParamArray ajustes() As String)
-        If servidor Is Nothing Then servidor = Server.Program.Iniciar("8731")
         Launcher.Program.EscribirSesion(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "session.txt"))
         For Each ajuste As String In ajustes
             Dim campos() As String = ajuste.Split("|"c)
