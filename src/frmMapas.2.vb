@@ -360,15 +360,14 @@ Partial Public Class frmMapas
 
     Private Sub PintarPushPinsRed(ByVal marca As String)
         Dim MiCapa As MapPoint.DataSet
-        Dim FileName As String = (PathTemp & "\" & "PUSHPINS_MAPA.txt").Replace("\\", "\")
         Dim iconoLocal As String = (PathTemp & "\" & "ICONO_" & Chr(contIconoMarcas) & ".bmp").Replace("\\", "\")
         Dim sql As String = "SELECT R.NOMBRE,R.LATITUD,R.LONGITUD " & _
                     "FROM GEO_REDES.DBO.REDES R " & _
                     "WHERE R.PRODUCT='" & Replace(UserInfo.Product, "'", "''") & "' " & _
                     "AND R.MARCA='" & Replace(marca, "'", "''") & "'"
 
-        If Not CrearFicheroFromSQL(sql, FileName, UserInfo.idiomaMappointENG) Then Exit Sub
-        MiCapa = MP.ActiveMap.DataSets.ImportData(FileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
+        MiCapa = ImportarCapa(sql, "PUSHPINS_MAPA.txt")
+        If MiCapa Is Nothing Then Exit Sub
         MiCapa.Name = marca
 
         contIconoMarcas += 1
@@ -731,8 +730,6 @@ otraParte:
     End Sub
 
     Private Sub generarMapa(ByVal tipo As tipoMapa, ByVal nivel As tipoNivelMapa, ByVal datoOwner As String, ByVal dato As String)
-        Dim MyFileName As String
-        Dim MiCapa As MapPoint.DataSet
         Dim tipoDato As tipoDatoMapa
         Dim campoDato As String = ""
         Dim sql As String
@@ -782,13 +779,7 @@ otraParte:
         End Select
         sql &= "GROUP BY " & UnidadNivelMapa(nivel) & " ORDER BY 1"
 
-        frmProgressDialog.PerformStep("Generando datos...")
-        MyFileName = PathTemp & "\" & "DATOS_MAPA.txt"
-        MyFileName = MyFileName.Replace("\\", "\")
-        BorrarCapasMapa(0, False)
-        If Not CrearFicheroFromSQL(sql, MyFileName, UserInfo.idiomaMappointENG) Then Exit Sub
-        MiCapa = MP.ActiveMap.DataSets.ImportData(MyFileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
-        TipoDisposicionDatosMapa(nivel, tipoDato, MiCapa, dato)
+        PintarDatosMapa(sql, nivel, tipoDato, dato)
     End Sub
 
     Private Function UnidadNivelMapa(ByVal nivel As tipoNivelMapa) As String
@@ -809,8 +800,6 @@ otraParte:
     End Function
 
     Private Sub generarMapaLider(ByVal tipo As tipoMapa, ByVal nivel As tipoNivelMapa, ByVal datoOwner As String, ByVal dato As String)
-        Dim MyFileName As String
-        Dim MiCapa As MapPoint.DataSet
         Dim marcasLider As String = ""
         Dim sql As String
 
@@ -835,13 +824,23 @@ otraParte:
                "FROM #MARCAS M " & _
                "WHERE M.MAT=(SELECT MAX(Y.MAT) FROM #MARCAS Y WHERE Y.NPROV=M.NPROV) ORDER BY 1"
 
+        PintarDatosMapa(sql, nivel, tipoDatoMapa.marca, dato)
+    End Sub
+
+    ' Escribe el resultado de la SQL en el fichero de datos y lo importa como capa del mapa; Nothing si no hay datos.
+    Private Function ImportarCapa(ByVal sql As String, ByVal nombreFichero As String) As MapPoint.DataSet
+        Dim FileName As String = (PathTemp & "\" & nombreFichero).Replace("\\", "\")
+        If Not CrearFicheroFromSQL(sql, FileName, UserInfo.idiomaMappointENG) Then Return Nothing
+        Return MP.ActiveMap.DataSets.ImportData(FileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
+    End Function
+
+    ' La capa de datos de los mapas del asistente, en lugar de las anteriores.
+    Private Sub PintarDatosMapa(ByVal sql As String, ByVal nivel As tipoNivelMapa, ByVal tipoDato As tipoDatoMapa, ByVal titulo As String)
+        Dim MiCapa As MapPoint.DataSet
         frmProgressDialog.PerformStep("Generando datos...")
-        MyFileName = PathTemp & "\" & "DATOS_MAPA.txt"
-        MyFileName = MyFileName.Replace("\\", "\")
         BorrarCapasMapa(0, False)
-        If Not CrearFicheroFromSQL(sql, MyFileName, UserInfo.idiomaMappointENG) Then Exit Sub
-        MiCapa = MP.ActiveMap.DataSets.ImportData(MyFileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
-        TipoDisposicionDatosMapa(nivel, tipoDatoMapa.marca, MiCapa, dato)
+        MiCapa = ImportarCapa(sql, "DATOS_MAPA.txt")
+        If MiCapa IsNot Nothing Then TipoDisposicionDatosMapa(nivel, tipoDato, MiCapa, titulo)
     End Sub
 
     ' Quita las capas de datos del mapa a partir de la posición "desde" y deja el mapa como guardado o no.
@@ -1474,15 +1473,14 @@ otraParte:
 
     Private Sub PintarTerritorio(ByVal filtro As String, ByVal IdZona As Integer, ByVal nombreCapa As String, ByVal nivel As tipoNivelMapa)
         Dim MiCapa As MapPoint.DataSet
-        Dim FileName As String = (PathTemp & "\" & "TERRITORIO_MAPA.txt").Replace("\\", "\")
         Dim sql As String = "SELECT DISTINCT replicate('0',5-LEN(cast(R.CPOST as varchar)))+CAST(R.CPOST as varchar) AS CP,C.NOMBRE AS TERRITORIO " & _
                             "FROM " & UserInfo.databaseRED & "Red_Redes R," & UserInfo.databaseRED & "Concesion_Redes C " & _
                             "WHERE R.ID_RED=" & UserInfo.idRed & " AND R.IDZONA=" & IdZona & " " & filtro & _
                             "AND C.ID_RED=R.ID_RED AND C.IDZONA=R.IDZONA AND C.IDCONCESION=R.IDCONCESION ORDER BY 1"
 
         frmProgressDialog.PerformStep("Generando territorio...")
-        If Not CrearFicheroFromSQL(sql, FileName, UserInfo.idiomaMappointENG) Then Exit Sub
-        MiCapa = MP.ActiveMap.DataSets.ImportData(FileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
+        MiCapa = ImportarCapa(sql, "TERRITORIO_MAPA.txt")
+        If MiCapa Is Nothing Then Exit Sub
         MiCapa.DisplayDataMap(MapPoint.GeoDataMapType.geoDataMapTypeShadedArea, MiCapa.Fields(2), MostrarDatosPor(nivel)).LegendTitle = nombreCapa
         MiCapa.Name = nombreCapa
     End Sub
