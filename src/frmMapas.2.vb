@@ -869,17 +869,19 @@ otraParte:
     Private Sub TipoDisposicionDatosMapa(ByVal nivel As tipoNivelMapa, ByVal tipoDato As tipoDatoMapa, ByVal MiCapa As MapPoint.DataSet, ByVal titulo As String)
         Dim tipoMapaMP As MapPoint.GeoDataMapType = MapPoint.GeoDataMapType.geoDataMapTypeShadedArea
         Dim dividirPor As MapPoint.Field = Nothing
-        Dim cuotas As Boolean = (nivel = tipoNivelMapa.municipio Or userTipoMapa() = tipoMapa.cuotas Or userTipoMapa() = tipoMapa.tartaCuotas)
+        Dim tipo As tipoMapa = userTipoMapa()
+        Dim mostrarPor As MapPoint.GeoShowDataBy = MostrarDatosPor(nivel)
+        Dim cuotas As Boolean = (nivel = tipoNivelMapa.municipio Or tipo = tipoMapa.cuotas Or tipo = tipoMapa.tartaCuotas)
 
-        If MostrarDatosPor(nivel) = MapPoint.GeoShowDataBy.geoShowByLatLong Then
+        If mostrarPor = MapPoint.GeoShowDataBy.geoShowByLatLong Then
             tipoMapaMP = If(cuotas, MapPoint.GeoDataMapType.geoDataMapTypeShadedCircle, MapPoint.GeoDataMapType.geoDataMapTypeSizedCircle)
         End If
         If cuotas Then dividirPor = MiCapa.Fields("DATO_2")
-        If nivel <> tipoNivelMapa.municipio And (userTipoMapa() = tipoMapa.tartaMatriculaciones Or userTipoMapa() = tipoMapa.tartaCuotas) Then
+        If nivel <> tipoNivelMapa.municipio And (tipo = tipoMapa.tartaMatriculaciones Or tipo = tipoMapa.tartaCuotas) Then
             tipoMapaMP = MapPoint.GeoDataMapType.geoDataMapTypePie
         End If
 
-        MiCapa.DisplayDataMap(tipoMapaMP, MiCapa.Fields("DATO"), MostrarDatosPor(nivel), 5, dividirPor).LegendTitle = titulo
+        MiCapa.DisplayDataMap(tipoMapaMP, MiCapa.Fields("DATO"), mostrarPor, 5, dividirPor).LegendTitle = titulo
         MiCapa.Name = titulo
     End Sub
 #End Region
