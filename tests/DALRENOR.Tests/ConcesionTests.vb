@@ -33,8 +33,8 @@ Public Class ConcesionTests
             ElegirConcesion(v, "MOTOR MADRID", "SEAT")
             v.Form.btnMapaConcesion.PerformClick()
             Assert.Equal({"MOTOR MADRID", "Zona de MOTOR MADRID", "RENAULT", "SEAT", "TOYOTA", "VOLKSWAGEN"}, v.Capas.Select(Function(c) c.Name))
-            Assert.Equal({"28001|MOTOR MADRID", "28010|MOTOR MADRID"}, v.Capas(0).Rows.Select(Function(r) String.Join("|", r)))
-            Assert.Equal({"28001|MOTOR MADRID", "28010|MOTOR MADRID", "28801|AUTO HENARES"}, v.Capas(1).Rows.Select(Function(r) String.Join("|", r)))
+            Assert.Equal({"28001|MOTOR MADRID", "28010|MOTOR MADRID"}, Ventana.Filas(v.Capas(0)))
+            Assert.Equal({"28001|MOTOR MADRID", "28010|MOTOR MADRID", "28801|AUTO HENARES"}, Ventana.Filas(v.Capas(1)))
             Assert.Equal({8, 16, 15, 5}, v.Capas.Skip(2).Select(Function(c) c.RecordCount))
 
             Assert.True(v.Form.FormsOpen.DetalleConcesion)
@@ -50,7 +50,7 @@ Public Class ConcesionTests
             ElegirConcesion(v, "BARNA MOTOR", "SEAT")
             v.Form.btnMapaMunicipios.PerformClick()
             Dim cuotas As MapPoint.DataSet = v.Capas.Last()
-            Assert.Equal({"41.3806|2.1697|1500|27", "41.393|2.175|300|9", "41.5463|2.1086|200|6"}, cuotas.Rows.Select(Function(r) String.Join("|", r)))
+            Assert.Equal({"41.3806|2.1697|1500|27", "41.393|2.175|300|9", "41.5463|2.1086|200|6"}, Ventana.Filas(cuotas))
             Assert.Equal("DATO_2", cuotas.DataMap.DivideByField)
             Assert.Equal({"BARCELONA|18|36|50", "SABADELL|2|6|33.33"}, Detalle())
         End Using

@@ -31,12 +31,12 @@ Public Class ToolbarTests
             v.ElegirDato(v.Form.btnDato, "Mercados", "PARTICULARES")
             v.Form.btnCalcular.PerformClick()
             v.PulsarBarra("btnPushPin")
-            Dim antes As String() = v.Capas.Select(Function(c) c.ToString() & String.Concat(c.Rows.Select(Function(r) String.Join("|", r)))).ToArray()
+            Dim antes As String() = v.Capas.Select(Function(c) c.ToString() & String.Concat(Ventana.Filas(c))).ToArray()
             Ventana.ConDialogos(Sub() v.PulsarBarra("btnGrabar"), Ventana.ElegirFichero(fichero))
             v.Form.MP.CloseMap()
             Ventana.ConDialogos(Sub() v.PulsarBarra("btnAbrir"), Ventana.ElegirFichero(fichero))
             Assert.Equal(fichero, v.Form.MP.ActiveMap.FullName)
-            Assert.Equal(antes, v.Capas.Select(Function(c) c.ToString() & String.Concat(c.Rows.Select(Function(r) String.Join("|", r)))))
+            Assert.Equal(antes, v.Capas.Select(Function(c) c.ToString() & String.Concat(Ventana.Filas(c))))
             Assert.Equal(2, antes.Length)
         End Using
     End Sub

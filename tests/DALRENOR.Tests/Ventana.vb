@@ -31,6 +31,11 @@ Friend Class Ventana
         End Get
     End Property
 
+    ' A layer's rows, each as its fields joined by "|".
+    Public Shared Function Filas(ByVal capa As MapPoint.DataSet) As IEnumerable(Of String)
+        Return capa.Rows.Select(Function(r) String.Join("|", r))
+    End Function
+
     ' Runs SQL on the data service, as the window does.
     Public Shared Function Consultar(ByVal sql As String) As DataSet
         Return New DALRENOR.ConexionWeb.Service().MyReader(sql, True, "DB_PASSWORD_PLACEHOLDER", "Table", "MERCADO")

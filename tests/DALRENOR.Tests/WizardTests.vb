@@ -1,9 +1,5 @@
 ' The map wizard: the dato menus, Calcular Mapa and Líder provincial, against the stand-in service and map control.
 Public Class WizardTests
-    Private Shared Function Filas(ByVal capa As MapPoint.DataSet) As IEnumerable(Of String)
-        Return capa.Rows.Select(Function(r) String.Join("|", r))
-    End Function
-
     Private Shared Function Submenu(ByVal v As Ventana, ByVal texto As String) As IEnumerable(Of String)
         Return v.Form.ContextMenu1.Items.OfType(Of ToolStripMenuItem).First(Function(i) i.Text = texto).DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text)
     End Function
@@ -37,7 +33,7 @@ Public Class WizardTests
             v.ElegirDato(v.Form.btnDato, "Mercados", "PARTICULARES")
             v.Form.btnCalcular.PerformClick()
             Dim capa As MapPoint.DataSet = v.Capas.Single()
-            Assert.Equal({"BARCELONA|32", "GIRONA|5", "MADRID|36", "VALENCIA|14"}, Filas(capa))
+            Assert.Equal({"BARCELONA|32", "GIRONA|5", "MADRID|36", "VALENCIA|14"}, Ventana.Filas(capa))
             Assert.Equal("PARTICULARES", capa.DataMap.LegendTitle)
             Assert.Equal(MapPoint.GeoShowDataBy.geoShowByRegion2, capa.DataMap.ShowDataBy)
             Assert.Equal("", capa.DataMap.DivideByField)
@@ -52,7 +48,7 @@ Public Class WizardTests
             v.ElegirDato(v.Form.btnDato, "GRUPO VW", "SEAT")
             v.Form.btnCalcular.PerformClick()
             Dim capa As MapPoint.DataSet = v.Capas.Single()
-            Assert.Equal({"08001|1500|27", "08010|300|9", "08201|200|6", "17001|200|5", "28001|1200|31", "28010|400|13", "28801|300|5", "46001|500|16", "46701|0|2"}, Filas(capa))
+            Assert.Equal({"08001|1500|27", "08010|300|9", "08201|200|6", "17001|200|5", "28001|1200|31", "28010|400|13", "28801|300|5", "46001|500|16", "46701|0|2"}, Ventana.Filas(capa))
             Assert.Equal("DATO_2", capa.DataMap.DivideByField)
             Assert.Equal(MapPoint.GeoShowDataBy.geoShowByZipCode, capa.DataMap.ShowDataBy)
         End Using
@@ -85,14 +81,14 @@ Public Class WizardTests
         Using v As New Ventana("DalreNor|VARIABLES|varCubo|")
             v.ElegirDato(v.Form.bntLider, "Marcas", "RENAULT")
             v.Form.btnCalcular.PerformClick()
-            Assert.Equal({"BARCELONA|SEAT|1100|20", "GIRONA|RENAULT|300|3", "MADRID|SEAT|800|19", "VALENCIA|TOYOTA|200|7"}, Filas(v.Capas.Single()))
+            Assert.Equal({"BARCELONA|SEAT|1100|20", "GIRONA|RENAULT|300|3", "MADRID|SEAT|800|19", "VALENCIA|TOYOTA|200|7"}, Ventana.Filas(v.Capas.Single()))
         End Using
         ' With a group, Líder's menu offers no brands of its own: the brand picked under the group in the Dato menu stays.
         Using v As New Ventana()
             v.ElegirDato(v.Form.btnDato, "GRUPO VW", "VOLKSWAGEN")
             Ventana.Pulsar(v.Form.bntLider)
             v.Form.btnCalcular.PerformClick()
-            Assert.Equal("VALENCIA|SEAT|400|5", Filas(v.Capas.Single()).Last())
+            Assert.Equal("VALENCIA|SEAT|400|5", Ventana.Filas(v.Capas.Single()).Last())
         End Using
     End Sub
 End Class
