@@ -804,8 +804,8 @@ otraParte:
         Dim sql As String
 
         frmProgressDialog.MostrarProgressBar(MyProductOnline, "Generando mapa...", 2, Me, 0, False)
-        ' El líder se busca entre las marcas del usuario o, si se eligió su grupo, entre las del grupo.
-        If datoOwner <> "Marcas" Then
+        ' El líder se busca entre todas las marcas del usuario (bajo Marcas o sus letras) o, si se eligió su grupo, entre las del grupo.
+        If Split(UserInfo.GruposMarcas.Replace("'", ""), ",").Contains(datoOwner) Then
             marcasLider = "WHERE D.MARCA IN (SELECT NombreSubGrupo FROM administracionOnline.dbo.usrGruposmarcasOnline " & _
                           "WHERE IdUser='" & Replace(UserInfo.IdUser, "'", "''") & "' " & _
                           "and PassUser='" & Replace(UserInfo.PassUser, "'", "''") & "' " & _

@@ -90,5 +90,22 @@ Public Class WizardTests
             v.Form.btnCalcular.PerformClick()
             Assert.Equal("VALENCIA|SEAT|400|5", Ventana.Filas(v.Capas.Single()).Last())
         End Using
+        ' Past 15 brands the menu groups them by initial letters: a brand picked under a letter group is led as under Marcas.
+        Dim filas As New List(Of String)
+        For Each fila As String In {"RENAULT|MALAGA|9", "FORD|MALAGA|2", "FORD|SEVILLA|10", "SKODA|SEVILLA|6", "FIAT|ZARAGOZA|8", "FORD|ZARAGOZA|1",
+                                    "ALFA ROMEO", "AUDI", "BMW", "CITROEN", "DACIA", "HONDA", "KIA", "MAZDA", "NISSAN", "OPEL", "PEUGEOT", "TOYOTA", "VOLVO"}
+            Dim campos() As String = (fila & "|MALAGA|1").Split("|"c)
+            filas.Add("('TURISMOS','1002','PARTICULARES','SUV','SUV MEDIO','" & campos(0) & "','" & campos(1) & "','" & campos(1) & "',29001," & campos(2) & ")")
+        Next
+        Try
+            Ventana.Consultar("INSERT INTO administracionOnline.dbo.usrDatosMapas VALUES " & String.Join(",", filas))
+            Using v As New Ventana("MIBERO|USUARIO|IdUnico|1002", "DalreNor|VARIABLES|varCubo|")
+                v.ElegirDato(v.Form.bntLider, "Marcas", "{E F G H}", "FORD")
+                v.Form.btnCalcular.PerformClick()
+                Assert.Equal({"MALAGA|RENAULT|200|9", "SEVILLA|FORD|1000|10", "ZARAGOZA|FIAT|100|8"}, Ventana.Filas(v.Capas.Single()))
+            End Using
+        Finally
+            Ventana.Consultar("DELETE FROM administracionOnline.dbo.usrDatosMapas WHERE IDUNICO='1002'")
+        End Try
     End Sub
 End Class
