@@ -93,7 +93,12 @@ Module AppServicioWeb
             With webDs
                 .Timeout = tiempoEnMs
 
-                urlWS = getUrlSw(aplicacion)
+                ' Sin el servicio de direcciones se usan la dirección guardada y el proxy del registro.
+                Try
+                    urlWS = getUrlSw(aplicacion)
+                Catch ex As Exception
+                    urlWS = Nothing
+                End Try
                 If urlWS IsNot Nothing Then
                     .Url = urlWS
                 End If
@@ -145,6 +150,7 @@ Module AppServicioWeb
             End With
 
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
 

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Net
 
 ' The window's start from the suite's session, the version check, the service address and the close.
 Public Class StartTests
@@ -22,6 +23,24 @@ Public Class StartTests
         Using New Ventana()
             Assert.Equal("http://localhost:8731/Service.asmx", DALRENOR.getWebApi("MIBERO"))
         End Using
+
+        ' The address lookup out of reach (a machine proxy not set up yet): the stored address and proxy still apply.
+        Dim proxyMaquina As IWebProxy = WebRequest.DefaultWebProxy
+        Try
+            WebRequest.DefaultWebProxy = New ProxySinConfigurar()
+            SaveSetting("MIBERO", "Inicio", "SW", "http://localhost:8731/Otro.asmx")
+            SaveSetting("MIBERO", "PROXY", "UsarProxy", "1")
+            SaveSetting("MIBERO", "PROXY", "url", "localhost")
+            SaveSetting("MIBERO", "PROXY", "port", "3128")
+            Dim servicio As New DALRENOR.ConexionWeb.Service()
+            Dim proxy As DALRENOR.ClassProxy = Nothing
+            DALRENOR.InicializarServicioWeb("MIBERO", 30000, servicio, proxy)
+            Assert.Equal("http://localhost:8731/Otro.asmx", servicio.Url)
+            Assert.Equal("http://localhost:3128/", CType(servicio.Proxy, WebProxy).Address.ToString())
+        Finally
+            WebRequest.DefaultWebProxy = proxyMaquina
+            DeleteSetting("MIBERO", "PROXY")
+        End Try
     End Sub
 
     <Fact>
@@ -55,6 +74,18 @@ Public Class StartTests
             Ventana.Consultar("UPDATE VERSIONES SET VERSION='1.0.0', ACT_OBLIGATORIA='False'")
         End Try
     End Sub
+
+    ' A machine proxy that is not set up yet: every request, this machine's too, goes to a port where nothing answers.
+    Private Class ProxySinConfigurar
+        Implements IWebProxy
+        Public Property Credentials As ICredentials Implements IWebProxy.Credentials
+        Public Function GetProxy(ByVal destino As Uri) As Uri Implements IWebProxy.GetProxy
+            Return New Uri("http://localhost:9/")
+        End Function
+        Public Function IsBypassed(ByVal destino As Uri) As Boolean Implements IWebProxy.IsBypassed
+            Return False
+        End Function
+    End Class
 
     Private Shared Function Ejecutar(ByVal programa As String, ByVal argumentos As String) As String
         Using p As Process = Process.Start(New ProcessStartInfo(programa, argumentos) With {.UseShellExecute = False, .RedirectStandardOutput = True})
