@@ -1704,7 +1704,7 @@ otraParte:
               "And A.IDPROV = B.IDPROV AND A.NMUNI=B.NMUNI AND A.CPOST=B.CPOST " &
               "GROUP BY T.LATITUD,T.LONGITUD "
         sql += "select DISTINCT Replace(TOTAL.LATITUD,'" & cultureMillesSeparator & "','" & cultureDecimalSeparator & "') as LATITUD ,Replace(TOTAL.LONGITUD,'" & cultureMillesSeparator & "','" & cultureDecimalSeparator & "') as LONGITUD,DATO=CASE WHEN SUM(TOTMARCA.MAT) is null THEN 0 ELSE SUM(TOTMARCA.MAT)*100 END,SUM(TOTAL.MAT) AS DATO_2 FROM #TOTALMARCA TOTMARCA RIGHT JOIN #TOTAL TOTAL ON TOTMARCA.LATITUD=TOTAL.LATITUD AND TOTMARCA.LONGITUD=TOTAL.LONGITUD GROUP BY TOTAL.LATITUD,TOTAL.LONGITUD"
-        CrearFicheroFromSQL(sql, MyFileName, UserInfo.idiomaMappointENG)
+        If Not CrearFicheroFromSQL(sql, MyFileName, UserInfo.idiomaMappointENG) Then Exit Sub
         MiCapa = MP.ActiveMap.DataSets.ImportData(MyFileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
         TipoDisposicionDatosMapa(tipoNivelMapa.municipio, tipoDatoMapa.segmento, MiCapa, MARCA)
 

@@ -54,6 +54,21 @@ Public Class ConcesionTests
             Assert.Equal("DATO_2", cuotas.DataMap.DivideByField)
             Assert.Equal({"BARCELONA|18|36|50", "SABADELL|2|6|33.33"}, Detalle())
         End Using
+
+        ' Registrations only in a postcode with no coordinates: the concession is drawn without a layer of shares.
+        Try
+            Ventana.Consultar("INSERT INTO Red_Redes VALUES (1, 'DEMO', 'NORTE', 4, 6, 39, 'TORRELAVEGA', 39300)")
+            Ventana.Consultar("INSERT INTO usrDatosMapas VALUES ('TURISMOS', '1001', 'PARTICULARES', 'SUV', 'SUV MEDIO', 'SEAT', 'CANTABRIA', 'TORRELAVEGA', 39300, 3)")
+            Using v As New Ventana()
+                ElegirConcesion(v, "CANTABRIA AUTO", "SEAT")
+                v.Form.btnMapaMunicipios.PerformClick()
+                Assert.Equal({"CANTABRIA AUTO", "Zona de CANTABRIA AUTO"}, v.Capas.Select(Function(c) c.Name))
+                Assert.Equal({"TORRELAVEGA|3|3|100"}, Detalle())
+            End Using
+        Finally
+            Ventana.Consultar("DELETE FROM Red_Redes WHERE CPOST=39300")
+            Ventana.Consultar("DELETE FROM usrDatosMapas WHERE CPOST=39300")
+        End Try
     End Sub
 
     <Fact>
