@@ -483,7 +483,7 @@ Partial Public Class frmMapas
                         For i = 0 To ds2.Tables("Table").Rows.Count - 1
                             MarcasUsuarios += "'" & ds2.Tables("Table").Rows(i).Item("NombreSubGrupo").ToString.Replace(Chr(34), "'") & "',"
                         Next
-                        MarcasUsuarios = MarcasUsuarios.Substring(0, MarcasUsuarios.Length - 1)
+                        MarcasUsuarios = MarcasUsuarios.TrimEnd(","c)
                         valuesMenu = Split(MarcasUsuarios.Replace("'", ""), ",")
                 End Select
 
@@ -514,7 +514,7 @@ Partial Public Class frmMapas
                         Dim subMenu(6) As Boolean
                         Dim miSubMenu(6) As ToolStripMenuItem
                         For i = 0 To UBound(valuesMenu)
-                            Select Case (valuesMenu(i).ToString.Substring(0, 1))
+                            Select Case (valuesMenu(i).ToString.ToUpper.Normalize(System.Text.NormalizationForm.FormD).Substring(0, 1))
                                 Case "A", "B", "C", "D"
                                     If Not subMenu(0) Then
                                         miSubMenu(0) = New ToolStripMenuItem("{A B C D}")
@@ -562,7 +562,7 @@ Partial Public Class frmMapas
 
 
                         For i = 0 To UBound(valuesMenu)
-                            Select Case (valuesMenu(i).ToString.Substring(0, 1))
+                            Select Case (valuesMenu(i).ToString.ToUpper.Normalize(System.Text.NormalizationForm.FormD).Substring(0, 1))
                                 Case "A", "B", "C", "D"
                                     Dim SubMenuGrupos As New ToolStripMenuItem(valuesMenu(i).ToString)
 
@@ -1013,6 +1013,7 @@ otraParte:
             Next
 
         Catch Ex As Exception
+            MsgBox("Error al leer las variables de los mapas." & vbCrLf & Ex.Message, MsgBoxStyle.Information, MyProductOnline)
         End Try
 
     End Sub
@@ -1098,7 +1099,6 @@ otraParte:
 
     Public Function CrearFicheroFromSQL(ByVal sql As String, ByVal FileName As String, Optional ByVal idiomaIngles As Boolean = False, Optional ByRef numRecords As Integer = 0) As Boolean
         Dim FileHandler = FreeFile()
-        FileOpen(FileHandler, FileName, OpenMode.Output, OpenAccess.Write)
         Dim ds As New DataSet()
         Dim columnHeaders As String = ""
         Dim fieldRecord As String = ""
@@ -1107,6 +1107,7 @@ otraParte:
 
         ds = WebDs.MyReader(sql, True, "DB_PASSWORD_PLACEHOLDER", "table", UserInfo.DataBase)
         numRecords = ds.Tables("table").Rows.Count
+        FileOpen(FileHandler, FileName, OpenMode.Output, OpenAccess.Write)
 
         If ds.Tables("table").Rows.Count > 0 Then
 
@@ -1122,7 +1123,7 @@ otraParte:
             Else
                 columnHeaders = Replace(UCase(columnHeaders), "LONGITUDE", "LONGITUD", , , CompareMethod.Binary)
                 columnHeaders = Replace(UCase(columnHeaders), "LATITUDE", "LATITUD", , , CompareMethod.Binary)
-                columnHeaders = Replace(UCase(columnHeaders), "TERRITORY", "TERRITORIO as TERRITORY", , , CompareMethod.Binary)
+                columnHeaders = Replace(UCase(columnHeaders), "TERRITORY", "TERRITORIO", , , CompareMethod.Binary)
             End If
 
             Print(FileHandler, columnHeaders & Chr(10) & Chr(13))
@@ -1149,6 +1150,7 @@ otraParte:
 
             Catch ex As Exception
                 MsgBox(ex.Message)
+                FileClose(FileHandler)
                 Return False
             End Try
 
@@ -1227,7 +1229,7 @@ otraParte:
         If ds.Tables("VERSIONES").Rows.Count > 0 Then
             Dim VersionBbdd As String
             VersionBbdd = ds.Tables("VERSIONES").Rows(0).Item("VERSION").ToString
-            If VersionBbdd > Application.ProductVersion Then
+            If New Version(VersionBbdd) > New Version(Application.ProductVersion) Then
                 Dim aRet As MsgBoxResult
                 If ds.Tables("VERSIONES").Rows(0).Item("ACT_OBLIGATORIA").ToString = "True" Then
                     aRet = MsgBox("Esta aplicación necesita una actualización." & Chr(13) & Chr(10) & "A continuación se cerrará. Pulse de nuevo para crear un mapa y se actualizará automáticamente.", MsgBoxStyle.Information, MyProductOnline)
