@@ -904,8 +904,8 @@ otraParte:
         Saver.DefaultExt = "ptm"
         Saver.Filter = "Ficheros de mapas (*.ptm)|*.ptm"
         Saver.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
-        Dim rawr As DialogResult = Saver.ShowDialog()
-        If rawr = Windows.Forms.DialogResult.OK Then
+        Dim resultado As DialogResult = Saver.ShowDialog()
+        If resultado = Windows.Forms.DialogResult.OK Then
             MP.SaveMapAs(Saver.FileName)
         Else
             Saver.Dispose()
@@ -915,9 +915,9 @@ otraParte:
     Private Sub btnImprimir_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles btnImprimir.ItemClick
         MP.ActiveMap.PageSetup.PaperSize = MapPoint.GeoPaperSize.geoPaperA4
         If MP.PaneState = MapPoint.GeoPaneState.geoPaneLegend Then
-            MP.ActiveMap.PrintOut("", "", 1, CType(6, MapPoint.GeoPrintArea), CType(2, MapPoint.GeoPrintQuality), CType(1, MapPoint.GeoPrintOrientation), False, True)
+            MP.ActiveMap.PrintOut("", "", 1, MapPoint.GeoPrintArea.geoPrintMapArea, MapPoint.GeoPrintQuality.geoPrintQualityNormal, MapPoint.GeoPrintOrientation.geoPrintPortrait, False, True)
         Else
-            MP.ActiveMap.PrintOut("", "", 1, CType(6, MapPoint.GeoPrintArea), CType(2, MapPoint.GeoPrintQuality), CType(1, MapPoint.GeoPrintOrientation), False, False)
+            MP.ActiveMap.PrintOut("", "", 1, MapPoint.GeoPrintArea.geoPrintMapArea, MapPoint.GeoPrintQuality.geoPrintQualityNormal, MapPoint.GeoPrintOrientation.geoPrintPortrait, False, False)
         End If
     End Sub
 
@@ -1440,7 +1440,7 @@ otraParte:
         frmProgressDialog.MostrarProgressBar(MyProductOnline, "Generando mapa...", 3, Me, 0, False)
         BorrarCapasMapa(0, False)
 
-        PintarConcesion(IDZONA, IDCON, 6)
+        PintarConcesion(IDZONA, IDCON, tipoNivelMapa.cp)
 
         PintarTerritorioConcesion(IDZONA, IDCON)
         frmProgressDialog.Close()
@@ -1654,7 +1654,7 @@ otraParte:
         frmProgressDialog.MostrarProgressBar(MyProductOnline, "Generando mapa...", 3, Me, 0, False)
         BorrarCapasMapa(0, False)
 
-        PintarConcesion(IDZONA, IDCON, 6)
+        PintarConcesion(IDZONA, IDCON, tipoNivelMapa.cp)
 
         PintarTerritorioConcesion(IDZONA, IDCON)
         frmProgressDialog.Close()
