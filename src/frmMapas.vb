@@ -834,7 +834,7 @@ otraParte:
         Return MP.ActiveMap.DataSets.ImportData(FileName, , MapPoint.GeoCountry.geoCountrySpain, MapPoint.GeoDelimiter.geoDelimiterTab)
     End Function
 
-    ' La capa de datos de los mapas del asistente, en lugar de las anteriores.
+    ' La capa de datos de los mapas del asistente, que sustituye a las capas que hubiera en el mapa.
     Private Sub PintarDatosMapa(ByVal sql As String, ByVal nivel As tipoNivelMapa, ByVal tipoDato As tipoDatoMapa, ByVal titulo As String)
         Dim MiCapa As MapPoint.DataSet
         frmProgressDialog.PerformStep("Generando datos...")

@@ -1,4 +1,4 @@
-' The progress window that the map jobs show while they build a map.
+' The progress window that the map buttons show while a map is built.
 Public Class frmProgressDialog
     Inherits DevExpress.XtraEditors.XtraForm
 
